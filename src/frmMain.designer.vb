@@ -38,7 +38,6 @@ Partial Class frmMain
         Me.ListFriend.Size = New System.Drawing.Size(360, 300)
         Me.ListFriend.TabIndex = 0
         Me.ListFriend.UseCompatibleStateImageBehavior = False
-        Me.ListFriend.View = System.Windows.Forms.View.SmallIcon
         '
         'txtMessage
         '
