@@ -4,9 +4,9 @@ Imports System.Threading
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 
 ' Drives frmLogin and frmMain through the page stand-in (stubs/MonoWebKit): each test writes its
-' own page, points CHAT_PAGE at it and makes the login window, which loads the page.
+' own page, points CHAT_PAGE at it and makes new default instances of the forms; the login window
+' loads the page.
 Public Class PageTests
-    Implements IDisposable
 
     Private Const Contacts As String = "<a title='通讯录'>通讯录</a><div mm-repeat='item in allContacts'>" &
         "<div class='ng-isolate-scope'><img src='al.png'/>Al</div><div class='ng-isolate-scope active'><img src='bea.png'/> Bea </div></div>"
@@ -21,6 +21,8 @@ Public Class PageTests
         File.WriteAllText(page, "<html><body>" & body & "</body></html>")
         Environment.SetEnvironmentVariable("MONO_BROWSER_ENGINE", "webkit")
         Environment.SetEnvironmentVariable("CHAT_PAGE", page)
+        quadalor.My.MyProject.Forms.frmLogin = Nothing
+        quadalor.My.MyProject.Forms.frmMain = Nothing
         Return quadalor.My.MyProject.Forms.frmLogin
     End Function
 
@@ -30,11 +32,6 @@ Public Class PageTests
             Application.DoEvents()
             Thread.Sleep(20)
         Loop
-    End Sub
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        quadalor.My.MyProject.Forms.frmLogin = Nothing
-        quadalor.My.MyProject.Forms.frmMain = Nothing
     End Sub
 
     <Fact>
@@ -74,7 +71,6 @@ Public Class PageTests
         Assert.Equal("被拉黑", form.SendIsCorpse("Bo"))
         Assert.Equal("", form.SendIsCorpse("Cy"))
         Assert.Equal("", form.SendIsCorpse("Zed"))
-        quadalor.My.MyProject.Forms.frmLogin = Nothing
         Assert.ThrowsAny(Of Exception)(Sub() Login(Contacts).SendIsCorpse("Bea"))
     End Sub
 
