@@ -127,11 +127,11 @@ Namespace Mono.WebKit
                     Case "get_Item" : result = Wrap(Of IElement)(list(args(0)))
                 End Select
             ElseIf node IsNot Nothing Then
-                Dim descendants As IEnumerable(Of XmlElement) = node.SelectNodes(".//*").Cast(Of XmlElement)()
+                Dim descendants = Function() node.SelectNodes(".//*").Cast(Of XmlElement)()
                 Select Case message.MethodName
-                    Case "GetElementsByTagName" : result = Wrap(Of IElementCollection)(descendants.Where(Function(e) e.LocalName = args(0)).ToList())
+                    Case "GetElementsByTagName" : result = Wrap(Of IElementCollection)(descendants().Where(Function(e) e.LocalName = args(0)).ToList())
                     Case "GetElementById"
-                        Dim found As XmlElement = descendants.FirstOrDefault(Function(e) e.GetAttribute("id") = args(0))
+                        Dim found As XmlElement = descendants().FirstOrDefault(Function(e) e.GetAttribute("id") = args(0))
                         If found IsNot Nothing Then result = Wrap(Of IElement)(found)
                     Case "GetAttribute" : result = DirectCast(node, XmlElement).GetAttribute(If(args(0) = "classname", "class", args(0)))
                     Case "get_InnerText" : result = node.InnerText
