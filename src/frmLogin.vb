@@ -18,7 +18,7 @@ Public Class frmLogin
     ''' events is set by the callers' sleeps.
     ''' </summary>
     <DllImport("user32.dll")> _
-    Private Shared Function PostMessage(ByVal hwnd As IntPtr, ByVal Msg As UInteger, ByVal wParam As Long, ByVal lParam As Long) As Boolean
+    Private Shared Function PostMessage(ByVal hwnd As IntPtr, ByVal Msg As UInteger, ByVal wParam As IntPtr, ByVal lParam As IntPtr) As Boolean
     End Function
     ''' <summary>
     ''' Simulates one full keystroke on the browser control: key-down, a 10 ms pause, then key-up,
@@ -264,8 +264,8 @@ Public Class frmLogin
         Dim chatDivs As HtmlElementCollection = chatList.GetElementsByTagName("div")
         Dim liststrs As List(Of HtmlElement) = (From i As HtmlElement In chatDivs Where i.GetAttribute("classname") = "info" Select i).ToList()
         For Each ii As HtmlElement In liststrs
-            If ii.GetElementsByTagName("h3")(0).InnerText.Trim = innertexts.Trim Then
-                Dim message As String = ii.GetElementsByTagName("p")(0).InnerText
+            If (ii.GetElementsByTagName("h3")(0).InnerText & "").Trim = innertexts.Trim Then
+                Dim message As String = ii.GetElementsByTagName("p")(0).InnerText & ""
                 If message.Contains("请先发送好友验证请求") Then
                     Return "被删除"
                 ElseIf message.Contains("但被对方拒收了") Then
@@ -281,8 +281,8 @@ Public Class frmLogin
     ''' <summary>
     ''' Filters contacts by name, then clicks the img whose src equals id, which is the Name key
     ''' stored by BindFriends. Next it opens the chat title, then the profile, and writes the
-    ''' remark, pressing Enter to commit. It returns True only when every step finishes without an
-    ''' exception.
+    ''' remark, pressing Enter to commit. It returns False when no img matches id, and True only when
+    ''' every step finishes without an exception.
     ''' </summary>
     Public Function SenMark(ByVal innertexts As String, ByVal id As String) As Boolean
 
@@ -301,12 +301,17 @@ Public Class frmLogin
             Threading.Thread.Sleep(500)
             Application.DoEvents()
             Dim liststrs As HtmlElement = (From i As HtmlElement In WebBrowser1.Document.GetElementsByTagName("div") Where i.GetAttribute("classname") = "contacts scrollbar-dynamic scroll-content" Select i).FirstOrDefault()
+            Dim clicked As Boolean = False
             For Each ii As HtmlElement In liststrs.GetElementsByTagName("img")
                 If ii.GetAttribute("src") = id Then
                     ii.InvokeMember("click")
+                    clicked = True
                     Exit For
                 End If
             Next
+            If clicked = False Then
+                Return False
+            End If
             Application.DoEvents()
             Threading.Thread.Sleep(500)
             Application.DoEvents()
