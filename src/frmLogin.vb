@@ -6,8 +6,8 @@ Imports System.Runtime.InteropServices
 ''' Automates the chat service's web page in the hosted browser by locating elements through their
 ''' attribute values and posting synthetic keystrokes to the control. A timer polls until the
 ''' signed-in account's nickname appears, then hides this form and shows frmMain. frmMain relies on
-''' the remaining members: BindFriends fills its friend list, sendsWxMessage and SendIsCorpse send a
-''' test message and read back the chat-list status, and SenMark edits a contact's remark.
+''' the remaining members: BindFriends fills its friend list, SendWxMessage and GetCorpseState
+''' send a test message and read back the chat-list status, and SetRemark edits a contact's remark.
 ''' Everything runs on the UI thread, with Sleep alternating with Application.DoEvents so the page
 ''' can handle input and re-render between steps.
 ''' </summary>
@@ -25,11 +25,11 @@ Public Class frmLogin
     ''' both posted to the control's window handle with a zero lParam. Exceptions are swallowed, so
     ''' the keystroke is best-effort.
     ''' </summary>
-    Sub DownKeyDown(ByVal ke As Keys)
+    Sub PressKey(ByVal key As Keys)
         Const WM_KEYDOWN As Integer = &H100
         Const WM_KEYUP As Integer = &H101 '按键抬起消息
         Try
-            PostMessage(Me.WebBrowser1.Handle, WM_KEYDOWN, CInt(ke), 0)
+            PostMessage(Me.WebBrowser1.Handle, WM_KEYDOWN, CInt(key), 0)
         Catch ex As Exception
 
         End Try
@@ -37,14 +37,14 @@ Public Class frmLogin
 
 
         Try
-            PostMessage(Me.WebBrowser1.Handle, WM_KEYUP, CInt(ke), 0)
+            PostMessage(Me.WebBrowser1.Handle, WM_KEYUP, CInt(key), 0)
         Catch ex As Exception
 
         End Try
 
     End Sub
 
-    Private Sub Form1_Load(sender As Object, e As EventArgs) Handles MyBase.Load
+    Private Sub frmLogin_Load(sender As Object, e As EventArgs) Handles MyBase.Load
     End Sub
 
     ''' <summary>
@@ -86,7 +86,7 @@ Public Class frmLogin
     ''' Builds the friend list by clicking the contacts tab and pressing Down repeatedly. After each
     ''' press it reads the div whose class is "ng-isolate-scope active", which is the highlighted
     ''' contact. Each newly highlighted name becomes a ListFriend item. Its Name key is the avatar
-    ''' src and its text is the trimmed name, and SenMark later uses that src to find the contact.
+    ''' src and its text is the trimmed name, and SetRemark later uses that src to find the contact.
     ''' </summary>
     Public Sub BindFriends()
         frmMain.ListFriend.Items.Clear()
@@ -109,7 +109,7 @@ Public Class frmLogin
             If sameCount >= 10 Then
                 Exit For
             End If
-            DownKeyDown(Keys.Down)
+            PressKey(Keys.Down)
             Application.DoEvents()
             Threading.Thread.Sleep(40)
             Application.DoEvents()
@@ -143,7 +143,7 @@ Public Class frmLogin
     ''' Opens the account menu through the avatar link, then clicks the anchor with the sign-out
     ''' title. If either element is missing, the exception is swallowed and the attempt simply ends.
     ''' </summary>
-    Public Sub logout()
+    Public Sub Logout()
         Try
             Dim Link As HtmlElementCollection = WebBrowser1.Document.GetElementsByTagName("a")
             Dim LL As HtmlElement = (From I As HtmlElement In Link Where (I.GetAttribute("ng-show") = "account.HeadImgUrl") Select I).FirstOrDefault
@@ -167,7 +167,7 @@ Public Class frmLogin
     ''' editArea and presses Return twice. It then checks the icon of the last "plain" message div
     ''' and returns False when that icon carries the failure class or when any step throws.
     ''' </summary>
-    Public Function sendsWxMessage(friendname As String, message As String) As Boolean
+    Public Function SendWxMessage(friendName As String, message As String) As Boolean
 
         ' "#RAND#" separates alternative texts, and one is picked uniformly. For example,
         ' "Hi#RAND#Hello" gives {"Hi","Hello"}, and Next(0, 2) picks index 0 or 1. Without the
@@ -185,7 +185,7 @@ Public Class frmLogin
 
                 If link33.GetAttribute("ng-model") = "keyword" Then
                     link33.Focus()
-                    link33.InnerText = friendname
+                    link33.InnerText = friendName
                     Exit For
                 End If
             Next
@@ -194,7 +194,7 @@ Public Class frmLogin
             Threading.Thread.Sleep(1000)
             Application.DoEvents()
 
-            DownKeyDown(Keys.Enter)
+            PressKey(Keys.Enter)
             Application.DoEvents()
             Threading.Thread.Sleep(100)
             Application.DoEvents()
@@ -211,7 +211,7 @@ Public Class frmLogin
             ' Random.Next excludes its upper bound, so this pause lasts 10–599 ms.
             Threading.Thread.Sleep(New Random().Next(10, 600))
             Application.DoEvents()
-            DownKeyDown(Keys.Return)
+            PressKey(Keys.Return)
 
 
             ' Focus is reapplied before the second Return, so the key reaches the edit area again.
@@ -224,7 +224,7 @@ Public Class frmLogin
 
             Application.DoEvents()
 
-            DownKeyDown(Keys.Return)
+            PressKey(Keys.Return)
 
             Application.DoEvents()
             Threading.Thread.Sleep(100)
@@ -252,19 +252,19 @@ Public Class frmLogin
         End Try
     End Function
     ''' <summary>
-    ''' Finds the chat-list entry whose h3 name equals innertexts, with both sides trimmed. It
+    ''' Finds the chat-list entry whose h3 name equals friendName, with both sides trimmed. It
     ''' returns the deleted marker if the preview contains the friend-verification prompt and the
     ''' blocked marker if it contains the rejection text. The first matching entry decides the
     ''' result, and no match gives "". There is no Try here, so a missing chat list throws to the
     ''' caller.
     ''' </summary>
-    Public Function SendIsCorpse(ByVal innertexts As String) As String
+    Public Function GetCorpseState(ByVal friendName As String) As String
         Dim links3 As HtmlElementCollection = WebBrowser1.Document.GetElementsByTagName("div")
         Dim chatList As HtmlElement = (From i As HtmlElement In links3 Where i.GetAttribute("mm-repeat") = "chatContact in chatList track by chatContact.UserName" Select i).FirstOrDefault
         Dim chatDivs As HtmlElementCollection = chatList.GetElementsByTagName("div")
         Dim liststrs As List(Of HtmlElement) = (From i As HtmlElement In chatDivs Where i.GetAttribute("classname") = "info" Select i).ToList()
         For Each ii As HtmlElement In liststrs
-            If (ii.GetElementsByTagName("h3")(0).InnerText & "").Trim = innertexts.Trim Then
+            If (ii.GetElementsByTagName("h3")(0).InnerText & "").Trim = friendName.Trim Then
                 Dim message As String = ii.GetElementsByTagName("p")(0).InnerText & ""
                 If message.Contains("请先发送好友验证请求") Then
                     Return "被删除"
@@ -279,12 +279,12 @@ Public Class frmLogin
 
     End Function
     ''' <summary>
-    ''' Filters contacts by name, then clicks the img whose src equals id, which is the Name key
-    ''' stored by BindFriends. Next it opens the chat title, then the profile, and writes the
-    ''' remark, pressing Enter to commit. It returns False when no img matches id, and True only when
-    ''' every step finishes without an exception.
+    ''' Filters contacts by name, then clicks the img whose src equals avatarSrc, which is the Name
+    ''' key stored by BindFriends. Next it opens the chat title, then the profile, and writes the
+    ''' remark, pressing Enter to commit. It returns False when no img matches avatarSrc, and True
+    ''' only when every step finishes without an exception.
     ''' </summary>
-    Public Function SenMark(ByVal innertexts As String, ByVal id As String) As Boolean
+    Public Function SetRemark(ByVal friendName As String, ByVal avatarSrc As String) As Boolean
 
         Try
             Dim links3 As HtmlElementCollection = WebBrowser1.Document.GetElementsByTagName("input")
@@ -293,7 +293,7 @@ Public Class frmLogin
 
                 If link33.GetAttribute("ng-model") = "keyword" Then
                     link33.Focus()
-                    link33.InnerText = innertexts
+                    link33.InnerText = friendName
                     Exit For
                 End If
             Next
@@ -303,7 +303,7 @@ Public Class frmLogin
             Dim liststrs As HtmlElement = (From i As HtmlElement In WebBrowser1.Document.GetElementsByTagName("div") Where i.GetAttribute("classname") = "contacts scrollbar-dynamic scroll-content" Select i).FirstOrDefault()
             Dim clicked As Boolean = False
             For Each ii As HtmlElement In liststrs.GetElementsByTagName("img")
-                If ii.GetAttribute("src") = id Then
+                If ii.GetAttribute("src") = avatarSrc Then
                     ii.InvokeMember("click")
                     clicked = True
                     Exit For
@@ -338,8 +338,8 @@ From I As HtmlElement In links5 _
             link6.Focus()
             ' Existing "AAAAA" text is stripped before the prefix is added, so marking twice gives
             ' the same result: "AAAAABob" stays "AAAAABob".
-            link6.InnerText = "AAAAA" & innertexts.Replace("AAAAA", "").Trim
-            DownKeyDown(Keys.Enter)
+            link6.InnerText = "AAAAA" & friendName.Replace("AAAAA", "").Trim
+            PressKey(Keys.Enter)
 
             Return True
 

@@ -65,13 +65,13 @@ Public Class PageTests
     End Sub
 
     <Fact>
-    Public Sub SendIsCorpseReadsTheChatList()
+    Public Sub GetCorpseStateReadsTheChatList()
         Dim form As quadalor.frmLogin = Login(ChatList)
-        Assert.Equal("被删除", form.SendIsCorpse("Dee "))
-        Assert.Equal("被拉黑", form.SendIsCorpse("Bo"))
-        Assert.Equal("", form.SendIsCorpse("Cy"))
-        Assert.Equal("", form.SendIsCorpse("Zed"))
-        Assert.ThrowsAny(Of Exception)(Sub() Login(Contacts).SendIsCorpse("Bea"))
+        Assert.Equal("被删除", form.GetCorpseState("Dee "))
+        Assert.Equal("被拉黑", form.GetCorpseState("Bo"))
+        Assert.Equal("", form.GetCorpseState("Cy"))
+        Assert.Equal("", form.GetCorpseState("Zed"))
+        Assert.ThrowsAny(Of Exception)(Sub() Login(Contacts).GetCorpseState("Bea"))
     End Sub
 
     <Fact>
