@@ -56,12 +56,12 @@ Public Class frmLogin
             Dim islogin As Boolean = False
             ' Appending "" turns a Nothing attribute or text into an empty string, so the
             ' comparisons below cannot throw on missing values.
-            Dim Link As HtmlElementCollection = WebBrowser1.Document.GetElementsByTagName("span")
+            Dim spans As HtmlElementCollection = WebBrowser1.Document.GetElementsByTagName("span")
             Application.DoEvents()
-            For Each link2 As HtmlElement In Link
+            For Each span As HtmlElement In spans
                 Application.DoEvents()
-                If (link2.GetAttribute("ng-bind-html") & "") = "account.NickName" Then
-                    If (link2.InnerText & "").Length >= 1 Then
+                If (span.GetAttribute("ng-bind-html") & "") = "account.NickName" Then
+                    If (span.InnerText & "").Length >= 1 Then
                         islogin = True
                     End If
                 End If
@@ -90,21 +90,21 @@ Public Class frmLogin
     ''' </summary>
     Public Sub BindFriends()
         frmMain.ListFriend.Items.Clear()
-        Dim links As HtmlElementCollection = WebBrowser1.Document.GetElementsByTagName("a")
-        Dim link As HtmlElement = (From I As HtmlElement In links Where I.GetAttribute("title") = "通讯录" Select I).FirstOrDefault
-        link.InvokeMember("click")
-        Dim Link2 As HtmlElement
+        Dim anchors As HtmlElementCollection = WebBrowser1.Document.GetElementsByTagName("a")
+        Dim contactsTab As HtmlElement = (From I As HtmlElement In anchors Where I.GetAttribute("title") = "通讯录" Select I).FirstOrDefault
+        contactsTab.InvokeMember("click")
+        Dim contactList As HtmlElement
         Application.DoEvents()
-        Dim links2 As HtmlElementCollection = WebBrowser1.Document.GetElementsByTagName("div")
-        Link2 = (From I As HtmlElement In links2 Where I.GetAttribute("mm-repeat") = "item in allContacts" Select I).FirstOrDefault
+        Dim divs As HtmlElementCollection = WebBrowser1.Document.GetElementsByTagName("div")
+        contactList = (From I As HtmlElement In divs Where I.GetAttribute("mm-repeat") = "item in allContacts" Select I).FirstOrDefault
 
-        Dim JJj As HtmlElement
+        Dim highlighted As HtmlElement
         Dim sameCount As Integer = 0
         Dim lastname As String = ""
         ' The loop ends after 10 consecutive presses that leave the same name highlighted, or
         ' after 10001 passes. For example, once the last contact is reached, presses 1–10 each
         ' raise sameCount, and on the next pass sameCount is 10 and the loop exits.
-        For lll As Integer = 0 To 10000
+        For pass As Integer = 0 To 10000
             Application.DoEvents()
             If sameCount >= 10 Then
                 Exit For
@@ -113,28 +113,28 @@ Public Class frmLogin
             Application.DoEvents()
             Threading.Thread.Sleep(40)
             Application.DoEvents()
-            Dim links3 As HtmlElementCollection = WebBrowser1.Document.GetElementsByTagName("div")
-            JJj = (From I As HtmlElement In links3 Where (I.GetAttribute("classname") = "ng-isolate-scope active") Select I).FirstOrDefault
+            Dim pageDivs As HtmlElementCollection = WebBrowser1.Document.GetElementsByTagName("div")
+            highlighted = (From I As HtmlElement In pageDivs Where (I.GetAttribute("classname") = "ng-isolate-scope active") Select I).FirstOrDefault
 
-            ' If no contact is highlighted, JJj is Nothing and reading InnerText throws. The pass
-            ' is then skipped and sameCount stays unchanged.
+            ' If no contact is highlighted, highlighted is Nothing and reading InnerText throws. The
+            ' pass is then skipped and sameCount stays unchanged.
             Try
-                If JJj.InnerText = lastname Then
+                If highlighted.InnerText = lastname Then
                     sameCount = sameCount + 1
                     Continue For
                 End If
-                lastname = JJj.InnerText
+                lastname = highlighted.InnerText
                 sameCount = 0
             Catch ex As Exception
                 Continue For
             End Try
 
-            Dim Ch As New ListViewItem
-            Ch.ImageIndex = 0
-            Ch.Name = JJj.GetElementsByTagName("img")(0).GetAttribute("src")
-            Ch.Text = (JJj.InnerText & "").Trim
-            Ch.Group = frmMain.ListFriend.Groups("ListViewGroupFriend")
-            frmMain.ListFriend.Items.Add(Ch)
+            Dim item As New ListViewItem
+            item.ImageIndex = 0
+            item.Name = highlighted.GetElementsByTagName("img")(0).GetAttribute("src")
+            item.Text = (highlighted.InnerText & "").Trim
+            item.Group = frmMain.ListFriend.Groups("ListViewGroupFriend")
+            frmMain.ListFriend.Items.Add(item)
 
         Next
 
@@ -145,15 +145,15 @@ Public Class frmLogin
     ''' </summary>
     Public Sub Logout()
         Try
-            Dim Link As HtmlElementCollection = WebBrowser1.Document.GetElementsByTagName("a")
-            Dim LL As HtmlElement = (From I As HtmlElement In Link Where (I.GetAttribute("ng-show") = "account.HeadImgUrl") Select I).FirstOrDefault
-            LL.InvokeMember("click")
+            Dim anchors As HtmlElementCollection = WebBrowser1.Document.GetElementsByTagName("a")
+            Dim avatarLink As HtmlElement = (From I As HtmlElement In anchors Where (I.GetAttribute("ng-show") = "account.HeadImgUrl") Select I).FirstOrDefault
+            avatarLink.InvokeMember("click")
             Application.DoEvents()
             Threading.Thread.Sleep(100)
             Application.DoEvents()
-            Dim L2 As HtmlElementCollection = WebBrowser1.Document.GetElementsByTagName("a")
-            Dim LL2 As HtmlElement = (From I As HtmlElement In L2 Where (I.GetAttribute("title") = "退出") Select I).FirstOrDefault
-            LL2.InvokeMember("click")
+            Dim menuAnchors As HtmlElementCollection = WebBrowser1.Document.GetElementsByTagName("a")
+            Dim logoutLink As HtmlElement = (From I As HtmlElement In menuAnchors Where (I.GetAttribute("title") = "退出") Select I).FirstOrDefault
+            logoutLink.InvokeMember("click")
             Application.DoEvents()
 
             Threading.Thread.Sleep(100)
@@ -172,20 +172,20 @@ Public Class frmLogin
         ' "#RAND#" separates alternative texts, and one is picked uniformly. For example,
         ' "Hi#RAND#Hello" gives {"Hi","Hello"}, and Next(0, 2) picks index 0 or 1. Without the
         ' marker, the array has one element and the message is unchanged.
-        Dim messg() As String = message.Replace("#RAND#", "※").Split("※"c)
+        Dim texts() As String = message.Replace("#RAND#", "※").Split("※"c)
         Dim rand As New Random
-        message = messg(rand.Next(0, messg.Count))
+        message = texts(rand.Next(0, texts.Count))
 
         Try
 
 
-            Dim Link3 As HtmlElementCollection = WebBrowser1.Document.GetElementsByTagName("input")
-            For Each link33 As HtmlElement In Link3
+            Dim inputs As HtmlElementCollection = WebBrowser1.Document.GetElementsByTagName("input")
+            For Each field As HtmlElement In inputs
                 Application.DoEvents()
 
-                If link33.GetAttribute("ng-model") = "keyword" Then
-                    link33.Focus()
-                    link33.InnerText = friendName
+                If field.GetAttribute("ng-model") = "keyword" Then
+                    field.Focus()
+                    field.InnerText = friendName
                     Exit For
                 End If
             Next
@@ -231,17 +231,17 @@ Public Class frmLogin
             Application.DoEvents()
 
 
-            Dim links2 As HtmlElementCollection = WebBrowser1.Document.GetElementsByTagName("div")
-            Dim simgs As New List(Of HtmlElement)
-            For Each ii As HtmlElement In links2
-                If ii.GetAttribute("classname") = "plain" Then
-                    simgs.Add(ii)
+            Dim divs As HtmlElementCollection = WebBrowser1.Document.GetElementsByTagName("div")
+            Dim plainDivs As New List(Of HtmlElement)
+            For Each div As HtmlElement In divs
+                If div.GetAttribute("classname") = "plain" Then
+                    plainDivs.Add(div)
                 End If
             Next
             ' Only the newest plain message is checked. If there are none, indexing throws and the
             ' Catch returns False.
-            Dim s5 As String = simgs(simgs.Count - 1).GetElementsByTagName("i")(0).GetAttribute("classname")
-            If s5 = "ico_fail web_wechat_message_fail" Then
+            Dim iconClass As String = plainDivs(plainDivs.Count - 1).GetElementsByTagName("i")(0).GetAttribute("classname")
+            If iconClass = "ico_fail web_wechat_message_fail" Then
                 Return False
             End If
 
@@ -259,16 +259,16 @@ Public Class frmLogin
     ''' caller.
     ''' </summary>
     Public Function GetCorpseState(ByVal friendName As String) As String
-        Dim links3 As HtmlElementCollection = WebBrowser1.Document.GetElementsByTagName("div")
-        Dim chatList As HtmlElement = (From i As HtmlElement In links3 Where i.GetAttribute("mm-repeat") = "chatContact in chatList track by chatContact.UserName" Select i).FirstOrDefault
+        Dim divs As HtmlElementCollection = WebBrowser1.Document.GetElementsByTagName("div")
+        Dim chatList As HtmlElement = (From i As HtmlElement In divs Where i.GetAttribute("mm-repeat") = "chatContact in chatList track by chatContact.UserName" Select i).FirstOrDefault
         Dim chatDivs As HtmlElementCollection = chatList.GetElementsByTagName("div")
-        Dim liststrs As List(Of HtmlElement) = (From i As HtmlElement In chatDivs Where i.GetAttribute("classname") = "info" Select i).ToList()
-        For Each ii As HtmlElement In liststrs
-            If (ii.GetElementsByTagName("h3")(0).InnerText & "").Trim = friendName.Trim Then
-                Dim message As String = ii.GetElementsByTagName("p")(0).InnerText & ""
-                If message.Contains("请先发送好友验证请求") Then
+        Dim entries As List(Of HtmlElement) = (From i As HtmlElement In chatDivs Where i.GetAttribute("classname") = "info" Select i).ToList()
+        For Each entry As HtmlElement In entries
+            If (entry.GetElementsByTagName("h3")(0).InnerText & "").Trim = friendName.Trim Then
+                Dim preview As String = entry.GetElementsByTagName("p")(0).InnerText & ""
+                If preview.Contains("请先发送好友验证请求") Then
                     Return "被删除"
-                ElseIf message.Contains("但被对方拒收了") Then
+                ElseIf preview.Contains("但被对方拒收了") Then
                     Return "被拉黑"
                 Else
                     Return ""
@@ -287,24 +287,24 @@ Public Class frmLogin
     Public Function SetRemark(ByVal friendName As String, ByVal avatarSrc As String) As Boolean
 
         Try
-            Dim links3 As HtmlElementCollection = WebBrowser1.Document.GetElementsByTagName("input")
-            For Each link33 As HtmlElement In links3
+            Dim inputs As HtmlElementCollection = WebBrowser1.Document.GetElementsByTagName("input")
+            For Each field As HtmlElement In inputs
                 Application.DoEvents()
 
-                If link33.GetAttribute("ng-model") = "keyword" Then
-                    link33.Focus()
-                    link33.InnerText = friendName
+                If field.GetAttribute("ng-model") = "keyword" Then
+                    field.Focus()
+                    field.InnerText = friendName
                     Exit For
                 End If
             Next
             Application.DoEvents()
             Threading.Thread.Sleep(500)
             Application.DoEvents()
-            Dim liststrs As HtmlElement = (From i As HtmlElement In WebBrowser1.Document.GetElementsByTagName("div") Where i.GetAttribute("classname") = "contacts scrollbar-dynamic scroll-content" Select i).FirstOrDefault()
+            Dim contacts As HtmlElement = (From i As HtmlElement In WebBrowser1.Document.GetElementsByTagName("div") Where i.GetAttribute("classname") = "contacts scrollbar-dynamic scroll-content" Select i).FirstOrDefault()
             Dim clicked As Boolean = False
-            For Each ii As HtmlElement In liststrs.GetElementsByTagName("img")
-                If ii.GetAttribute("src") = avatarSrc Then
-                    ii.InvokeMember("click")
+            For Each avatar As HtmlElement In contacts.GetElementsByTagName("img")
+                If avatar.GetAttribute("src") = avatarSrc Then
+                    avatar.InvokeMember("click")
                     clicked = True
                     Exit For
                 End If
@@ -315,30 +315,30 @@ Public Class frmLogin
             Application.DoEvents()
             Threading.Thread.Sleep(500)
             Application.DoEvents()
-            Dim links4 As HtmlElementCollection = WebBrowser1.Document.GetElementsByTagName("div")
-            Dim link4 As HtmlElement = (From i As HtmlElement In links4 Where i.GetAttribute("classname") = "title poi" Select i).FirstOrDefault
-            link4.InvokeMember("click")
+            Dim divs As HtmlElementCollection = WebBrowser1.Document.GetElementsByTagName("div")
+            Dim chatTitle As HtmlElement = (From i As HtmlElement In divs Where i.GetAttribute("classname") = "title poi" Select i).FirstOrDefault
+            chatTitle.InvokeMember("click")
             Application.DoEvents()
             Threading.Thread.Sleep(500)
             Application.DoEvents()
-            Dim links5 As HtmlElementCollection = WebBrowser1.Document.GetElementsByTagName("img")
-            Dim link5 As HtmlElement = ( _
-From I As HtmlElement In links5 _
+            Dim imgs As HtmlElementCollection = WebBrowser1.Document.GetElementsByTagName("img")
+            Dim profileAvatar As HtmlElement = ( _
+From I As HtmlElement In imgs _
                     Where I.GetAttribute("ng-click") = "showProfile($event,currentContact.UserName)" _
                                     Select I).FirstOrDefault()
-            link5.InvokeMember("click")
+            profileAvatar.InvokeMember("click")
             Application.DoEvents()
             ' Waits a random 500–4999 ms for the profile panel to appear.
             Threading.Thread.Sleep(New Random().Next(500, 5000))
             Application.DoEvents()
-            Dim links6 As HtmlElementCollection = WebBrowser1.Document.GetElementsByTagName("p")
-            Dim link6 As HtmlElement = ( _
-                From I As HtmlElement In links6 _
+            Dim paragraphs As HtmlElementCollection = WebBrowser1.Document.GetElementsByTagName("p")
+            Dim remark As HtmlElement = ( _
+                From I As HtmlElement In paragraphs _
                                 Where I.GetAttribute("classname") = "value J_Text ng-binding" Select I).FirstOrDefault()
-            link6.Focus()
+            remark.Focus()
             ' Existing "AAAAA" text is stripped before the prefix is added, so marking twice gives
             ' the same result: "AAAAABob" stays "AAAAABob".
-            link6.InnerText = "AAAAA" & friendName.Replace("AAAAA", "").Trim
+            remark.InnerText = "AAAAA" & friendName.Replace("AAAAA", "").Trim
             PressKey(Keys.Enter)
 
             Return True
@@ -354,7 +354,7 @@ From I As HtmlElement In links5 _
     ''' control range, runs Copy, and reads Clipboard.GetImage. This replaces whatever was on the
     ''' clipboard.
     ''' </summary>
-    Private Function GetWebImage(WebCtl As WebBrowser, ImgeTag As HtmlElement) As Image
+    Private Function GetWebImage(WebCtl As WebBrowser, imageTag As HtmlElement) As Image
         Dim mHtmlDoc As HTMLDocument
         Dim mHtmlBody As HTMLBody
         Dim mImageRange As IHTMLControlRange
@@ -363,17 +363,17 @@ From I As HtmlElement In links5 _
         mHtmlDoc = WebCtl.Document.DomDocument
         mHtmlBody = mHtmlDoc.body()
         mImageRange = mHtmlBody.createControlRange()
-        mImageElement = ImgeTag.DomElement
+        mImageElement = imageTag.DomElement
         mImageRange.add(mImageElement)
         mImageRange.execCommand("Copy", False, Nothing)
-        Dim objimage As Image = Clipboard.GetImage
+        Dim copied As Image = Clipboard.GetImage
         Try
 
 
         Catch ex As Exception
 
         End Try
-        Return objimage
+        Return copied
     End Function
 
 End Class
