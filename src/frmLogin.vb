@@ -367,12 +367,6 @@ From I As HtmlElement In imgs _
         mImageRange.add(mImageElement)
         mImageRange.execCommand("Copy", False, Nothing)
         Dim copied As Image = Clipboard.GetImage
-        Try
-
-
-        Catch ex As Exception
-
-        End Try
         Return copied
     End Function
 
